@@ -1,0 +1,84 @@
+Imports Windows.Foundation
+Imports Windows.UI.Input
+Imports Windows.UI.Xaml
+Imports Windows.UI.Xaml.Controls
+Imports Windows.UI.Xaml.Input
+Imports Windows.UI.Xaml.Media
+
+' Starts the app as Windows would, through App's Main, with HOME a folder of the test's own,
+' and acts as its user.
+Public Class AppTests
+    Implements IDisposable
+
+    Private ReadOnly home As String = Directory.CreateTempSubdirectory().FullName
+    Private ReadOnly records As String = Path.Combine(home, "Pictures", "ClaudiaData2")
+    Private ReadOnly photo As String = Path.Combine(home, "Pictures", "Claudia", "photo.jpg")
+    Private page As MainPage
+
+    Public Sub New()
+        Environment.SetEnvironmentVariable("HOME", home)
+        Directory.CreateDirectory(Path.GetDirectoryName(photo))
+        File.WriteAllBytes(photo, {1, 2, 3})
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(home, True)
+    End Sub
+
+    Private Sub Start()
+        App.Main({})
+        page = CType(CType(Window.Current.Content, Frame).Content, MainPage)
+    End Sub
+
+    ' Clicks readButton and answers the picker with that path ("" cancels).
+    Private Sub Pick(path As String)
+        Console.SetIn(New StringReader(path))
+        page.readButton.PerformClick()
+    End Sub
+
+    Private Shared Sub AssertImage(element As UIElement, width As Double, height As Double, left As Double, top As Double)
+        Dim image = CType(element, Image)
+        Assert.Equal({width, height, left, top}, {image.Width, image.Height, Canvas.GetLeft(image), Canvas.GetTop(image)})
+    End Sub
+
+    <Fact>
+    Public Sub StartFillsTheLists()
+        Directory.CreateDirectory(records)
+        File.WriteAllText(Path.Combine(records, "old.xml"), "<Claudia/>")
+        Start()
+        Assert.Equal({"old.xml"}, page.fileListBox.Items)
+        Assert.Equal(3, page.claudiaListBox.Items.Count)
+        Assert.Equal("ms-appx:///Images/claudia2_small.png", CType(page.claudiaListBox.Items(1), ClaudiaInfo).ClaudiaImage)
+        Assert.Equal({"こんにちは", "ありがとう"}, page.soundListBox.Items)
+    End Sub
+
+    <Fact>
+    Public Sub ReadButtonPutsThePhotoOnTheCanvasAndACancelClearsIt()
+        Start()
+        Pick(photo)
+        AssertImage(page.Canvas1.Children.Single(), 640, 480, 0, 0)
+        Assert.True(page.claudiaListBox.IsEnabled)
+        Pick("")
+        Assert.Empty(page.Canvas1.Children)
+        Assert.False(page.claudiaListBox.IsEnabled)
+    End Sub
+
+    <Fact>
+    Public Sub PickingAClaudiaPutsHerOnThePhoto()
+        Start()
+        page.soundListBox.IsEnabled = False
+        Pick(photo)
+        page.claudiaListBox.SelectedIndex = 0
+        Assert.True(page.soundListBox.IsEnabled)
+        Assert.Equal(2, page.Canvas1.Children.Count)
+        AssertImage(page.Canvas1.Children(1), 400, 400, 0, 0)
+    End Sub
+
+    <Fact>
+    Public Sub PickingASoundEnablesSave()
+        Start()
+        page.saveButton.IsEnabled = False
+        page.soundListBox.SelectedIndex = 0
+        Assert.True(page.saveButton.IsEnabled)
+    End Sub
+End Class
