@@ -179,6 +179,11 @@ Public NotInheritable Class MainPage
         ' Each selection adds another image above the photo; only readButton and saving clear the
         ' canvas.
         Dim image1 As New Image With {.Width = 400, .Height = 400, .Source = myImageSource}
+        myTrans = New CompositeTransform
+        image1.RenderTransform = myTrans
+        image1.ManipulationMode = ManipulationModes.TranslateX Or ManipulationModes.TranslateY Or ManipulationModes.Scale
+        AddHandler image1.ManipulationDelta, AddressOf OnManipulationDelta
+        myClaudiaImage = image1
         Canvas1.Children.Add(image1)
 
     End Sub

@@ -36,6 +36,17 @@ Public Class AppTests
         page.readButton.PerformClick()
     End Sub
 
+    ' A photo, the second Claudia moved by (30, 20) and pinched by 1.5, the second sound, then save.
+    Private Function SaveRecord(photoPath As String) As String
+        Pick(photoPath)
+        page.claudiaListBox.SelectedIndex = 1
+        Dim pinch As New ManipulationDelta With {.Translation = New Point With {.X = 30, .Y = 20}, .Scale = 1.5F}
+        page.Canvas1.Children.Last().PerformManipulationDelta(New ManipulationDeltaRoutedEventArgs With {.Delta = pinch})
+        page.soundListBox.SelectedIndex = 1
+        page.saveButton.PerformClick()
+        Return Directory.GetFiles(records).Single()
+    End Function
+
     Private Shared Sub AssertImage(element As UIElement, width As Double, height As Double, left As Double, top As Double)
         Dim image = CType(element, Image)
         Assert.Equal({width, height, left, top}, {image.Width, image.Height, Canvas.GetLeft(image), Canvas.GetTop(image)})
@@ -80,5 +91,21 @@ Public Class AppTests
         page.saveButton.IsEnabled = False
         page.soundListBox.SelectedIndex = 0
         Assert.True(page.saveButton.IsEnabled)
+    End Sub
+
+    <Fact>
+    Public Sub SaveWritesTheMovedAndPinchedClaudia()
+        Start()
+        Dim record = SaveRecord(photo)
+        Assert.Matches("^\d{4}年\d{2}月\d{2}日\d{2}時\d{2}分\d{2}秒\.xml$", Path.GetFileName(record))
+        Dim info = XElement.Load(record).Element("Info")
+        Dim claudia = info.Element("Image")
+        Assert.Equal({"600", "600", "30", "20", "thanks.wav", "claudia2.png"},
+                     {claudia.@Width, claudia.@Height, claudia.@Left, claudia.@Top, claudia.@Wav, claudia.Value})
+        Assert.Equal("photo.jpg", info.Element("PersonalImage").Value)
+        Assert.Empty(page.Canvas1.Children)
+        Assert.Equal({Path.GetFileName(record)}, page.fileListBox.Items)
+        Assert.False(page.saveButton.IsEnabled)
+        Assert.False(page.soundListBox.IsEnabled)
     End Sub
 End Class
