@@ -13,6 +13,30 @@ Public NotInheritable Class DataShowPage
     Inherits Page
     Private mySelectedFile As String
 
+    ' Shows the chosen record's photo and Claudia where they were saved, and readies its sound.
+    Protected Overrides Async Sub OnNavigatedTo(e As NavigationEventArgs)
+        mySelectedFile = CStr(e.Parameter)
+        Dim pictureFolder = Await KnownFolders.PicturesLibrary.CreateFolderAsync("ClaudiaData2", CreationCollisionOption.OpenIfExists)
+        Dim info = XElement.Parse(Await FileIO.ReadTextAsync(Await pictureFolder.GetFileAsync(mySelectedFile))).<Info>.First()
+        Try
+            Dim claudiaFolder = Await KnownFolders.PicturesLibrary.CreateFolderAsync("Claudia", CreationCollisionOption.OpenIfExists)
+            Await ImageShow(Await claudiaFolder.GetFileAsync(info.<PersonalImage>.Value), info.<PersonalImage>.First())
+        Catch ex As IO.FileNotFoundException
+            ErrorShow()
+        End Try
+        Await ImageShow(Await StorageFile.GetFileFromPathAsync("Images/" & info.<Image>.Value), info.<Image>.First())
+        MediaElement1.Source = New Uri("ms-appx:///Sounds/" & info.<Image>.@Wav)
+        MyBase.OnNavigatedTo(e)
+    End Sub
+    Private Async Function ImageShow(imageFile As StorageFile, saved As XElement) As Task
+        Dim myImageSource As New BitmapImage
+        myImageSource.SetSource(Await imageFile.OpenReadAsync)
+        Dim image1 As New Image With {.Width = CDbl(saved.@Width), .Height = CDbl(saved.@Height), .Source = myImageSource}
+        Canvas.SetLeft(image1, CDbl(saved.@Left))
+        Canvas.SetTop(image1, CDbl(saved.@Top))
+        ShowArea.Children.Add(image1)
+    End Function
+
     Private Sub playButton_Click(sender As Object, e As Windows.UI.Xaml.RoutedEventArgs) Handles playButton.Click
         MediaElement1.Play()
     End Sub

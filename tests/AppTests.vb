@@ -47,6 +47,11 @@ Public Class AppTests
         Return Directory.GetFiles(records).Single()
     End Function
 
+    Private Function OpenRecord() As DataShowPage
+        page.fileListBox.SelectedIndex = 0
+        Return CType(page.myFrame.Content, DataShowPage)
+    End Function
+
     Private Shared Sub AssertImage(element As UIElement, width As Double, height As Double, left As Double, top As Double)
         Dim image = CType(element, Image)
         Assert.Equal({width, height, left, top}, {image.Width, image.Height, Canvas.GetLeft(image), Canvas.GetTop(image)})
@@ -107,5 +112,61 @@ Public Class AppTests
         Assert.Equal({Path.GetFileName(record)}, page.fileListBox.Items)
         Assert.False(page.saveButton.IsEnabled)
         Assert.False(page.soundListBox.IsEnabled)
+    End Sub
+
+    <Fact>
+    Public Sub OpeningARecordShowsItsPicturesWhereTheyWereSaved()
+        Start()
+        SaveRecord(photo)
+        Dim show = OpenRecord()
+        Assert.Equal(Visibility.Visible, page.myFrame.Visibility)
+        Assert.Equal(2, show.ShowArea.Children.Count)
+        AssertImage(show.ShowArea.Children(0), 640, 480, 303, 167)
+        AssertImage(show.ShowArea.Children(1), 600, 600, 30, 20)
+    End Sub
+
+    <Fact>
+    Public Sub ARecordWhosePhotoIsNotInTheClaudiaFolderShowsTheMessageAndHerAlone()
+        Dim elsewhere = Path.Combine(home, "photo2.jpg")
+        File.Copy(photo, elsewhere)
+        Start()
+        SaveRecord(elsewhere)
+        Dim output As New StringWriter
+        Console.SetOut(output)
+        Dim show = OpenRecord()
+        Assert.Contains("ピクチャフォルダ内のClaudiaサブフォルダ内の画像を指定してください。", output.ToString())
+        AssertImage(show.ShowArea.Children.Single(), 600, 600, 30, 20)
+    End Sub
+
+    <Fact>
+    Public Sub PlayPlaysTheRecordsSound()
+        Start()
+        SaveRecord(photo)
+        Dim show = OpenRecord()
+        show.playButton.PerformClick()
+        Assert.Equal(New Uri("ms-appx:///Sounds/thanks.wav"), show.MediaElement1.Source)
+        Assert.Equal(MediaElementState.Playing, show.MediaElement1.CurrentState)
+    End Sub
+
+    <Fact>
+    Public Sub DeleteRemovesTheRecord()
+        Start()
+        Dim record = SaveRecord(photo)
+        Dim show = OpenRecord()
+        show.delButton.PerformClick()
+        Assert.False(File.Exists(record))
+        Assert.Empty(show.ShowArea.Children)
+        Assert.Equal(Visibility.Visible, show.delTextBlock.Visibility)
+        Assert.False(show.playButton.IsEnabled)
+    End Sub
+
+    <Fact>
+    Public Sub BackHidesTheRecordAndListsTheRest()
+        Start()
+        SaveRecord(photo)
+        OpenRecord().delButton.PerformClick()
+        page.backButton.PerformClick()
+        Assert.Equal(Visibility.Collapsed, page.myFrame.Visibility)
+        Assert.Empty(page.fileListBox.Items)
     End Sub
 End Class
