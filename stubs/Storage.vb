@@ -40,6 +40,7 @@ Namespace Windows.Storage
             Return StorageFile.GetFileFromPathAsync(IO.Path.Combine(Path, name))
         End Function
 
+        ' The app asks only for ReplaceExisting: the file is made anew.
         Public Function CreateFileAsync(desiredName As String, options As CreationCollisionOption) As Task(Of StorageFile)
             Dim file = IO.Path.Combine(Path, desiredName)
             IO.File.Create(file).Dispose()
