@@ -24,7 +24,7 @@ Public NotInheritable Class DataShowPage
         Catch ex As IO.FileNotFoundException
             ErrorShow()
         End Try
-        Await ImageShow(Await StorageFile.GetFileFromPathAsync("Images/" & info.<Image>.Value), info.<Image>.First())
+        Await ImageShow(Await StorageFile.GetFileFromApplicationUriAsync(New Uri("ms-appx:///Images/" & info.<Image>.Value)), info.<Image>.First())
         MediaElement1.Source = New Uri("ms-appx:///Sounds/" & info.<Image>.@Wav)
         MyBase.OnNavigatedTo(e)
     End Sub

@@ -172,7 +172,7 @@ Public NotInheritable Class MainPage
     End Sub
     Private Async Sub claudiaShow()
 
-        Me.claudiaImage = Await StorageFile.GetFileFromPathAsync("Images/" & claudiaImageFileName)
+        Me.claudiaImage = Await StorageFile.GetFileFromApplicationUriAsync(New Uri("ms-appx:///Images/" & claudiaImageFileName))
 
         Dim myImageSource As New BitmapImage
         myImageSource.SetSource(Await Me.claudiaImage.OpenReadAsync)

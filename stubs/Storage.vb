@@ -55,10 +55,15 @@ Namespace Windows.Storage
             Me.Path = path
         End Sub
 
-        ' A relative path is relative to the app's folder, the current directory.
+        ' As on Windows, the path must be absolute.
         Public Shared Function GetFileFromPathAsync(path As String) As Task(Of StorageFile)
+            If Not IO.Path.IsPathRooted(path) Then Throw New ArgumentException("The path is not absolute.", NameOf(path))
             If Not File.Exists(path) Then Throw New FileNotFoundException("No such file.", path)
             Return Task.FromResult(New StorageFile(path))
+        End Function
+
+        Public Shared Function GetFileFromApplicationUriAsync(uri As Uri) As Task(Of StorageFile)
+            Return GetFileFromPathAsync(IO.Path.GetFullPath(Windows.UI.Xaml.Application.AppPath(uri)))
         End Function
 
         Public Function OpenReadAsync() As Task(Of IRandomAccessStream)
