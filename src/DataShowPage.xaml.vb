@@ -30,7 +30,9 @@ Public NotInheritable Class DataShowPage
     End Sub
     Private Async Function ImageShow(imageFile As StorageFile, saved As XElement) As Task
         Dim myImageSource As New BitmapImage
-        myImageSource.SetSource(Await imageFile.OpenReadAsync)
+        Using strm As IRandomAccessStream = Await imageFile.OpenReadAsync
+            myImageSource.SetSource(strm)
+        End Using
         Dim image1 As New Image With {.Width = CDbl(saved.@Width), .Height = CDbl(saved.@Height), .Source = myImageSource}
         Canvas.SetLeft(image1, CDbl(saved.@Left))
         Canvas.SetTop(image1, CDbl(saved.@Top))

@@ -148,7 +148,9 @@ Public NotInheritable Class MainPage
             If Me.myPeronalImage IsNot Nothing Then
 
                 Dim myImageSource As New BitmapImage
-                myImageSource.SetSource(Await Me.myPeronalImage.OpenReadAsync)
+                Using strm As IRandomAccessStream = Await Me.myPeronalImage.OpenReadAsync
+                    myImageSource.SetSource(strm)
+                End Using
                 ' 640×480 fills Canvas1 and matches the PersonalImage size written on save.
                 Dim image1 As New Image With {.Width = 640, .Height = 480, .Source = myImageSource}
                 Canvas1.Children.Add(image1)
@@ -175,7 +177,9 @@ Public NotInheritable Class MainPage
         Me.claudiaImage = Await StorageFile.GetFileFromApplicationUriAsync(New Uri("ms-appx:///Images/" & claudiaImageFileName))
 
         Dim myImageSource As New BitmapImage
-        myImageSource.SetSource(Await Me.claudiaImage.OpenReadAsync)
+        Using strm As IRandomAccessStream = Await Me.claudiaImage.OpenReadAsync
+            myImageSource.SetSource(strm)
+        End Using
         ' Each selection adds another image above the photo; only readButton and saving clear the
         ' canvas.
         Dim image1 As New Image With {.Width = 400, .Height = 400, .Source = myImageSource}
