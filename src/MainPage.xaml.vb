@@ -23,7 +23,7 @@ Public NotInheritable Class MainPage
     Private myFileName As String
     Private xmldoc As XElement
     Private claudiaImageFileName As String
-    Private myPeronalImage As StorageFile
+    Private myPersonalImage As StorageFile
     Private SoundFile As String
     Private soundXml As XElement
     Private mySelectedFile As String
@@ -139,16 +139,16 @@ Public NotInheritable Class MainPage
             fileOpenPicker.SuggestedStartLocation = PickerLocationId.PicturesLibrary
             fileOpenPicker.FileTypeFilter.Add(".jpg")
 
-            Me.myPeronalImage = Await fileOpenPicker.PickSingleFileAsync()
+            Me.myPersonalImage = Await fileOpenPicker.PickSingleFileAsync()
 
-            ' A cancelled pick leaves myPeronalImage Nothing; reading its Path throws here, so the
+            ' A cancelled pick leaves myPersonalImage Nothing; reading its Path throws here, so the
             ' Catch disables claudiaListBox.
-            Me.myFileName = System.IO.Path.GetFileNameWithoutExtension(myPeronalImage.Path) & ".jpg"
+            Me.myFileName = System.IO.Path.GetFileNameWithoutExtension(myPersonalImage.Path) & ".jpg"
 
-            If Me.myPeronalImage IsNot Nothing Then
+            If Me.myPersonalImage IsNot Nothing Then
 
                 Dim myImageSource As New BitmapImage
-                Using strm As IRandomAccessStream = Await Me.myPeronalImage.OpenReadAsync
+                Using strm As IRandomAccessStream = Await Me.myPersonalImage.OpenReadAsync
                     myImageSource.SetSource(strm)
                 End Using
                 ' 640×480 fills Canvas1 and matches the PersonalImage size written on save.
