@@ -111,7 +111,7 @@ Public NotInheritable Class MainPage
 
         xmldoc = XElement.Load("claudia.xml")
         Dim claudiaObject As New List(Of ClaudiaInfo)
-        For Each child As XElement In (From xml In xmldoc.Descendants("Item"))
+        For Each child As XElement In xmldoc.Descendants("Item")
             ' The list shows the "small" picture, but selection reads "Large" from the Item at the
             ' same index, so both lookups rely on the Item order in claudia.xml.
             claudiaObject.Add(New ClaudiaInfo With {.ClaudiaImage = "ms-appx:///Images/" & child.Attribute("small").Value})
@@ -121,7 +121,7 @@ Public NotInheritable Class MainPage
         soundXml = XElement.Load("sound.xml")
         Dim soundObject As New List(Of String)
 
-        For Each child As XElement In (From xml In soundXml.Descendants("Item"))
+        For Each child As XElement In soundXml.Descendants("Item")
             ' The list shows "word", but selection stores "wav" from the Item at the same index,
             ' so both depend on the Item order in sound.xml.
             soundObject.Add(child.Attribute("word").Value)
@@ -205,9 +205,7 @@ Public NotInheritable Class MainPage
                           </Info>
                       </Claudia>
 
-        Dim claudiaNode As XNode = Claudia
-        Dim parsedElement As XElement = XElement.Parse(claudiaNode.ToString)
-        Dim str As String = parsedElement.ToString
+        Dim str As String = Claudia.ToString
 
         ' The name has one-second resolution and ReplaceExisting, so two saves within the same
         ' second leave only the later record.
