@@ -16,8 +16,8 @@ Public NotInheritable Class DataShowPage
     ' Shows the chosen record's photo and Claudia where they were saved, and readies its sound.
     Protected Overrides Async Sub OnNavigatedTo(e As NavigationEventArgs)
         mySelectedFile = CStr(e.Parameter)
-        Dim pictureFolder = Await KnownFolders.PicturesLibrary.CreateFolderAsync("ClaudiaData2", CreationCollisionOption.OpenIfExists)
-        Dim info = XElement.Parse(Await FileIO.ReadTextAsync(Await pictureFolder.GetFileAsync(mySelectedFile))).<Info>.First()
+        Dim dataFolder = Await KnownFolders.PicturesLibrary.CreateFolderAsync("ClaudiaData2", CreationCollisionOption.OpenIfExists)
+        Dim info = XElement.Parse(Await FileIO.ReadTextAsync(Await dataFolder.GetFileAsync(mySelectedFile))).<Info>.First()
         Try
             Dim claudiaFolder = Await KnownFolders.PicturesLibrary.CreateFolderAsync("Claudia", CreationCollisionOption.OpenIfExists)
             Await ImageShow(Await claudiaFolder.GetFileAsync(info.<PersonalImage>.Value), info.<PersonalImage>.First())
@@ -47,16 +47,16 @@ Public NotInheritable Class DataShowPage
         Await errorMessageDialog.ShowAsync()
     End Sub
     ''' <summary>
-    ''' Deletes the selected picture from ClaudiaData2, then clears the display; the folder is
+    ''' Deletes the selected record from ClaudiaData2, then clears the display; the folder is
     ''' created if absent.
     ''' </summary>
     Private Async Sub delButton_Click(sender As Object, e As Windows.UI.Xaml.RoutedEventArgs) Handles delButton.Click
         'アプリケーション独自のフォルダー取得
-        Dim pictureFolder = Await Windows.Storage.KnownFolders.PicturesLibrary.CreateFolderAsync("ClaudiaData2", CreationCollisionOption.OpenIfExists)
+        Dim dataFolder = Await Windows.Storage.KnownFolders.PicturesLibrary.CreateFolderAsync("ClaudiaData2", CreationCollisionOption.OpenIfExists)
 
         ' mySelectedFile must be a file name directly inside that folder.
-        Dim photoFile As StorageFile = Await pictureFolder.GetFileAsync(mySelectedFile)
-        Await photoFile.DeleteAsync()
+        Dim recordFile As StorageFile = Await dataFolder.GetFileAsync(mySelectedFile)
+        Await recordFile.DeleteAsync()
 
         ' Runs only after DeleteAsync completes, so the images stay if the delete throws.
         ShowArea.Children.Clear()
